@@ -379,7 +379,7 @@ Public Class Version
     End Sub
     Public Shared Sub Update()
         '更新執行檔及Updater
-        If System.Windows.Forms.Application.ExecutablePath <> (ApplicationPath & Updater) Then
+        If System.Windows.Forms.Application.ExecutablePath <> IO.Path.GetFullPath(ApplicationPath & Updater) Then
             Call UpdateUpdater()
             Process.Start(ApplicationPath & Updater)
             System.Windows.Forms.Application.Exit()
