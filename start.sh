@@ -17,7 +17,7 @@ registry=~/.mono/registry/CurrentUser/software/raldetro/alvevio
 mkdir -p $registry
 printf '<values>\n<value name="AlveVioPath" type="string">%s/AlveVio/</value>\n</values>\n' "$run" > $registry/values.xml
 mono stubs/UpdateHost/bin/Debug/net48/UpdateHost.exe "$run/www" $port &
-trap "kill $!" EXIT
+trap "kill $! 2>/dev/null || true" EXIT
 sleep 1
 # The pipe ends once the Updater, the Updater it restarts from AlveVioPath and the application have all ended.
 DISPLAY=${DISPLAY:-:99} MONO_IOMAP=all MONO_PATH=$bin http_proxy=http://127.0.0.1:$port UserProfile="$run/home" \
