@@ -32,6 +32,7 @@ Public Class VersionTests
         File.SetLastWriteTime(Patch, New Date(2000, 1, 1))
         Assert.Contains("AlveVio.POS started", Host.StartUpdater())
         Assert.Equal(New Date(2000, 1, 1), File.GetLastWriteTime(Patch))
+        Assert.Equal(File.ReadAllBytes(Patch), File.ReadAllBytes(Version.BackupPath & Version.Application))
     End Sub
 
     <Fact>
@@ -101,21 +102,29 @@ Public Class VersionTests
     End Sub
 
     <Fact>
-    Public Sub UpdateHostAlive_IsNotKeptAfterAFailureAndFillsLocalIP()
-        GetType(Public_Module).GetField("_UpdateHostAlive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+    Public Sub UpdateHostAlive_TrustsASuccessFor300SecondsButNoFailureAndFillsLocalIP()
+        Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        GetType(Public_Module).GetField("_UpdateHostAlive", Flags).SetValue(Nothing, False)
         Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Free.Start()
-        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", CType(Free.LocalEndpoint, Net.IPEndPoint).Port)
+        Dim Gone As New Net.WebProxy("127.0.0.1", CType(Free.LocalEndpoint, Net.IPEndPoint).Port)
         Free.Stop()
         Try
+            Net.WebRequest.DefaultWebProxy = Gone
+            Assert.False(UpdateHostAlive())
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", Host.Port)
+            Assert.True(UpdateHostAlive())
+            Assert.Equal("127.0.0.1", LocalIP)
+            LocalIP = "no address"
+            Assert.Equal("127.0.0.1", LocalIP)
+
+            Net.WebRequest.DefaultWebProxy = Gone
+            Assert.True(UpdateHostAlive())
+            GetType(Public_Module).GetField("_UpdateHostAliveCheckTime", Flags).SetValue(Nothing, Now.AddSeconds(-301))
             Assert.False(UpdateHostAlive())
         Finally
             Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", Host.Port)
         End Try
-        Assert.True(UpdateHostAlive())
-        Assert.Equal("127.0.0.1", LocalIP)
-        LocalIP = "no address"
-        Assert.Equal("127.0.0.1", LocalIP)
     End Sub
 
     <Fact>
