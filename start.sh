@@ -16,6 +16,8 @@ cp $bin/Updater.exe "$run/www/POS/"
 registry=~/.mono/registry/CurrentUser/software/raldetro/alvevio
 mkdir -p $registry
 printf '<values>\n<value name="AlveVioPath" type="string">%s/AlveVio/</value>\n</values>\n' "$run" > $registry/values.xml
+# The stand-in host's certificates are trusted under XDG_CONFIG_HOME: for this run alone.
+export XDG_CONFIG_HOME="$run/config"
 mono stubs/UpdateHost/bin/Debug/net48/UpdateHost.exe "$run/www" $port &
 trap "kill $! 2>/dev/null || true" EXIT
 sleep 1

@@ -207,7 +207,7 @@ Public Class Version
     End Property
     Public Shared ReadOnly Property UpdateURL() As String
         Get
-            Return "http://" & UpdateHost & "/"
+            Return "https://" & UpdateHost & "/"
         End Get
     End Property
     Public Shared ReadOnly Property UpdatePOS() As String

@@ -23,6 +23,8 @@ Public Class Host
         File.Copy(Path.Combine(Bin, "Updater.exe"), Served("POS/Updater.exe"))
         Directory.CreateDirectory(Path.Combine(Root, "home/Desktop"))
         Environment.SetEnvironmentVariable("UserProfile", Path.Combine(Root, "home"))
+        ' The stand-in host makes its certificates trusted under XDG_CONFIG_HOME: here, for these runs alone.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
 
         Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Free.Start()

@@ -41,7 +41,7 @@ Public Class VersionTests
         ConfigInfo.Delete("UpdateHost")
         Assert.Equal("AlveVio POS", Version.Title)
         Assert.True(ConfigInfo.IsExist("Title"))
-        Assert.Equal("http://upgrade.pos-vendor.example/POS/", Version.UpdatePOS)
+        Assert.Equal("https://upgrade.pos-vendor.example/POS/", Version.UpdatePOS)
         Version.UpdateHost = "localhost"
         Assert.Equal("ftp://localhost/POS/", Version.UploadPOS)
         ConfigInfo.Delete("UpdateHost")
