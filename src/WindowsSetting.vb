@@ -53,7 +53,7 @@ Public Class WindowsSetting
                             Dim data As Byte() = RegKey.GetValue("ShellState")
                             ' A clear bit &H20 means single click: &H04 reads as OneClick, &H24 as
                             ' DoubleClick.
-                            If ((data(4) And &H20) = &H0) Then
+                            If ((data(4) And ExplorerShellLink.DoubleClick) = 0) Then
                                 Return ExplorerShellLink.OneClick
                             Else
                                 RegKey.Close()
@@ -75,9 +75,9 @@ Public Class WindowsSetting
                             If value = ExplorerShellLink.OneClick Then
                                 ' Only bit &H20 changes; the rest of the array is written back as
                                 ' it was read.
-                                data(4) = (data(4) And &HDFUI)
+                                data(4) = (data(4) And ExplorerShellLink.OneClick)
                             Else
-                                data(4) = (data(4) Or &H20UI)
+                                data(4) = (data(4) Or ExplorerShellLink.DoubleClick)
                             End If
                             RegKey.SetValue("ShellState", data, Microsoft.Win32.RegistryValueKind.Binary)
                             RegKey.Close()
