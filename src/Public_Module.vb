@@ -1,19 +1,19 @@
 Imports System.Text.RegularExpressions
 
 Public Module Public_Module
-	Private Const IP As String = "\b(?:(?:25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.){3}(?:25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\b"
+	Private Const IPv4Pattern As String = "\b(?:(?:25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.){3}(?:25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\b"
 	Private _LocalIP As String = ""
 
 	Public Property LocalIP As String
 		Get
 			' An empty or non-address value triggers a server check, which fills the address from
 			' the response.
-			If Not Regex.IsMatch(_LocalIP, IP) Then UpdateHostAlive
+			If Not Regex.IsMatch(_LocalIP, IPv4Pattern) Then UpdateHostAlive
 			Return _LocalIP
 		End Get
 		Set
 			' Values without an IPv4 address are ignored; a matching string is stored whole.
-			If Regex.IsMatch(Value, IP) Then _LocalIP = Value
+			If Regex.IsMatch(Value, IPv4Pattern) Then _LocalIP = Value
 		End Set
 	End Property
 
@@ -21,7 +21,7 @@ Public Module Public_Module
 	Private _UpdateHostAlive As Boolean = False
 	Private _UpdateHostAliveCheckTime As Date = Now
 	Private Const _UpdateCheckURL As String = "http://upgrade.updatehost.example/API?IP"
-	Public Const CheckTimeout As Integer = &H1000
+	Public Const CheckTimeout As Integer = 4096
 
 	Public Function UpdateHostAlive() As Boolean
 
@@ -36,7 +36,6 @@ Public Module Public_Module
 				Try
 
 					HTTPrequest = Net.WebRequest.Create(_UpdateCheckURL)
-					' 4096 milliseconds.
 					HTTPrequest.Timeout = CheckTimeout
 					Using HTTPresponse As Net.HttpWebResponse = HTTPrequest.GetResponse
 						Using sr As IO.StreamReader = New IO.StreamReader(HTTPresponse.GetResponseStream)
