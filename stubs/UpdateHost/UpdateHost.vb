@@ -25,9 +25,11 @@ Module UpdateHost
             Dim Stream As IO.Stream = Client.GetStream()
             Dim Request = ReadHead(Stream).Split(" "c)
             If Request(0) = "CONNECT" Then
+                ' The certificate is trusted before the caller starts its handshake, which looks for the trusted roots.
+                Dim HostCertificate = Certificate(Request(1).Split(":"c)(0))
                 Write(Stream, "HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
                 Dim Secure As New Net.Security.SslStream(Stream)
-                Secure.AuthenticateAsServer(Certificate(Request(1).Split(":"c)(0)))
+                Secure.AuthenticateAsServer(HostCertificate)
                 Stream = Secure
                 Request = ReadHead(Stream).Split(" "c)
             End If
